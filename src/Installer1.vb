@@ -112,7 +112,7 @@ Imports System.Security.AccessControl
         keyopen.Close()
         '添加默认打开程序
         keyopen = Registry.ClassesRoot.CreateSubKey(filetShell)
-        keyopen.SetValue("", execPath & " ""%1""")
+        keyopen.SetValue("", """" & execPath & """ ""%1""")
         keyopen.Close()
 
         '关联文件图标
