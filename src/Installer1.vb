@@ -105,13 +105,13 @@ Imports System.Security.AccessControl
 
         ' FileType可能的值:".fta"  ".dfta"
         Dim programName As String = fileType
-        Dim filetShell As String = programName & "\shell\open\command"
+        Dim fileTypeShell As String = programName & "\shell\open\command"
         '创建文件类型
         keyopen = Registry.ClassesRoot.CreateSubKey(programName)
         keyopen.SetValue("", fileType & " file")
         keyopen.Close()
         '添加默认打开程序
-        keyopen = Registry.ClassesRoot.CreateSubKey(filetShell)
+        keyopen = Registry.ClassesRoot.CreateSubKey(fileTypeShell)
         keyopen.SetValue("", """" & execPath & """ ""%1""")
         keyopen.Close()
 
